@@ -1,0 +1,8 @@
+using System.Windows;
+
+namespace ReaderWebPluginSetup
+{
+    public partial class App : Application
+    {
+    }
+}
