@@ -2206,7 +2206,7 @@ namespace ReaderService
         private void InitializeComponent()
         {
             components = new System.ComponentModel.Container();
-            this.ServiceName = "Service1";
+            this.ServiceName = "ReaderService";
         }
 
         #endregion
