@@ -42,7 +42,7 @@ Public Class Form1
 
     '---------S50/S70  -------
     Private Sub btnS50_S70_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnS50_S70.Click
-        Dim st As UShort
+        Dim st As Short
         Dim cardsnr As UInteger = 0
         Dim buf(), key() As Byte
         Dim blk As Byte
@@ -143,7 +143,7 @@ Public Class Form1
 
     '---------非接触式CPU卡复位------
     Private Sub btnContactlessCpu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnContactlessCpu.Click
-        Dim st As UShort
+        Dim st As Short
         Dim cardsnr As UInteger = 0
         Dim buf(50), rcv(256), res() As Byte
         Dim _size As Byte = 0, atrlen As UInteger = 0
@@ -203,7 +203,7 @@ Public Class Form1
 
     'SAM卡接触式CPU卡复位
     Private Sub btnContactCpu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnContactCpu.Click
-        Dim st As UShort
+        Dim st As Short
         Dim buf(50), rcv(256), rst() As Byte
         Dim _size As Byte = 0, atrlen As UInteger = 0
         Dim Tlen As Integer

@@ -8,7 +8,7 @@ namespace ReaderService
 /// call goes straight to the DLL. Most calls return a short status code, and GetErrMsg turns that
 /// code into text.
 /// </summary>
-class Reader
+public class Reader
 {
 /// <summary>
 /// A bare file name is resolved by the Windows DLL search order, so the library must sit beside the
