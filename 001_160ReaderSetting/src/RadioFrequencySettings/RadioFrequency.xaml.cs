@@ -264,6 +264,12 @@ namespace _160ReaderSetting.RadioFrequencySettings
                     case 0x04:
                         rbDecimalSeventeen.IsChecked = true;
                         break;
+                    case 0x06:
+                        rb4H5D4H5D.IsChecked = true;
+                        break;
+                    case 0x07:
+                        rb2H3D4H5D.IsChecked = true;
+                        break;
                     case 0x10:
                         rbHexadecimalEightFour.IsChecked = true;
                         break;
@@ -357,10 +363,10 @@ namespace _160ReaderSetting.RadioFrequencySettings
                     cbSuffix.SelectedIndex = 2;
                     break;
                 case 0x4D:
-                    cbSuffix.SelectedIndex = 0;
+                    cbSuffix.SelectedIndex = 3;
                     break;
                 case 0xf4:
-                    cbSuffix.SelectedIndex = 0;
+                    cbSuffix.SelectedIndex = 4;
                     break;
                 case 0x29: 
                     break;
