@@ -70,6 +70,8 @@ namespace Fleck
 
             public Behavior()
             {
+                // Browsers offer permessage-deflate, whose replies WebSocketSharp sends garbled to them.
+                IgnoreExtensions = true;
                 Connection.Owner = this;
             }
 

@@ -83,14 +83,17 @@ short hc_exit(intptr_t icdev)
     return 0;
 }
 
+/* len 0 asks for the whole version text, NUL-terminated. */
 short srd_ver(intptr_t icdev, short len, unsigned char *data_buffer)
 {
-    static const char version[] = "HC-STANDIN V1.00  ";
+    static const char version[] = "HC-STANDIN V01.000";
 
     if (check_handle(icdev))
         return ERR_HANDLE;
-    if (len <= 0 || len > (short)sizeof version - 1)
+    if (len < 0 || len > (short)sizeof version)
         return ERR_PARAM;
+    if (len == 0)
+        len = sizeof version;
     memcpy(data_buffer, version, len);
     return 0;
 }
