@@ -17,6 +17,7 @@
 #define ERR_COUNTER   -8   /* the error counter is used up: the card is locked */
 #define ERR_NOAUTH    -9   /* the operation needs an authentication or a code presented first */
 #define ERR_FILE      -10  /* a file cannot be written */
+#define ERR_NONDEF    -11  /* the tag is not NDEF formatted */
 #define ERR_COMMAND   -40  /* command not recognised */
 
 /* 0 when icdev is a handle that hc_init returned and hc_exit has not closed, else ERR_HANDLE. */

@@ -218,6 +218,7 @@ unsigned short getErrMsg(short st, int32_t lg, unsigned char *byMsg)
         { ERR_COUNTER, "密码错误次数已用完，卡已锁死", "Error counter used up, card locked" },
         { ERR_NOAUTH, "未认证或未校验密码", "Not authenticated" },
         { ERR_FILE, "文件写入失败", "Failed to write the file" },
+        { ERR_NONDEF, "标签未格式化为NDEF", "The tag is not NDEF formatted" },
         { ERR_COMMAND, "不能识别的命令", "Unrecognized command" },
     };
     const char *text = lg == 0 ? "未知错误" : "Unknown error";
