@@ -29,4 +29,27 @@ int card_value(const char *key, char *out, int size);
 /* Reads the card file's value of key as hex bytes into out (at most size); returns the byte count, or -1. */
 int card_hex(const char *key, unsigned char *out, int size);
 
+/* A code the card compares what is presented with (security code, erase key, password): len bytes, all 0xFF until
+ * changed. A wrong one lowers counter (none left: ERR_COUNTER), the right one restores it to max and counts as
+ * presented until the next wrong one. */
+struct code { unsigned char value[8]; int len; short max, counter; int presented; };
+
+/* A memory card: present while its card-file key exists. On first use mem (size bytes) is filled with 0xFF, then
+ * with the key's hex value from address 0, and init (when set) runs; after that it keeps what calls write. When
+ * set, sc must be presented before a write, and prot flags the protected bytes among the first nprot (1 = protected). */
+struct chip { const char *key; long size; unsigned char *mem; struct code *sc; unsigned char *prot; long nprot;
+              void (*init)(void); int loaded; };
+
+void code_init(struct code *k, int n, int len, short max);
+short code_check(struct code *k, const unsigned char *data, int len);
+short code_change(struct code *k, const unsigned char *data, int len);
+short code_read(struct code *k, unsigned char *out, int len);
+
+/* check_handle, then ERR_NOCARD unless the card is present; loads it on first use. */
+short chip_ready(intptr_t icdev, struct chip *c);
+/* ERR_PARAM unless offset..offset+len-1 lies within max bytes. */
+short chip_range(long offset, long len, long max);
+short chip_read(intptr_t icdev, struct chip *c, long offset, long len, unsigned char *buf);
+short chip_write(intptr_t icdev, struct chip *c, long offset, long len, const unsigned char *data);
+
 #endif
