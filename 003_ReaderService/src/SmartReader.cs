@@ -33,7 +33,7 @@ namespace ReaderService
         {
             byte[] buf = new byte[18];
             short st = Reader.srd_ver(Handle(str), 18, buf);
-            rStr = Encoding.Default.GetString(buf).Trim();
+            rStr = Text(buf);
             return st;
         }
 

@@ -15,6 +15,7 @@ static unsigned int baud_rate = 115200;
 static int usb_number;
 static int rf_on = 1;
 static unsigned char protocol;
+static unsigned char reader_mode; /* 0 passive, 1 active */
 
 short check_handle(intptr_t icdev)
 {
@@ -203,6 +204,17 @@ short rf_select_protocal(intptr_t icdev, unsigned char protype)
     if (check_handle(icdev))
         return ERR_HANDLE;
     protocol = protype;
+    return 0;
+}
+
+/* rw 0 reads the mode (0 passive, 1 active) into rap; rw 1 sets it to wap first. */
+short dv_convert(intptr_t icdev, unsigned char rw, unsigned char *rap, unsigned char wap)
+{
+    if (check_handle(icdev))
+        return ERR_HANDLE;
+    if (rw)
+        reader_mode = wap;
+    *rap = reader_mode;
     return 0;
 }
 

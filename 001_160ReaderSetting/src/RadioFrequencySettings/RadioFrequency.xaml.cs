@@ -143,11 +143,13 @@ namespace _160ReaderSetting.RadioFrequencySettings
 
         /// <summary>
         /// A positive handle means the reader opened. The version query, beep and mode query follow
-        /// only then. On any failure the handle value is passed to GetErrMsg as the error code.
+        /// only then. A failed init passes its negative handle to GetErrMsg as the error code, a
+        /// failed mode query its own status.
         /// </summary>
         private void btnConnectDevice_Click(object sender, RoutedEventArgs e)
         {
             icdev = Reader.hc_init(100, 9600);
+            short st = (short)icdev.ToInt32();
 
             if (icdev.ToInt32() > 0)
             {
@@ -158,7 +160,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
 
                 // Queries the current mode into ap. In passive mode (0) the setting controls are
                 // disabled, in active mode they are enabled.
-                if (Reader.dv_convert(icdev, 0x00, out ap, 0x00) == 0)
+                if ((st = Reader.dv_convert(icdev, 0x00, out ap, 0x00)) == 0)
                 {
                     btnReaderMode.Visibility = Visibility.Visible;
                     if (ap == 0x00)
@@ -176,8 +178,8 @@ namespace _160ReaderSetting.RadioFrequencySettings
                     return;
                 }
             }
-            // Reached when init fails or the mode query fails; the same message path covers both.
-            tbResult.Text = Reader.GetErrMsg(lag, (short)icdev.ToInt32());
+            // Reached when init fails or the mode query fails; st holds the failed call's code.
+            tbResult.Text = Reader.GetErrMsg(lag, st);
         }
 
         /// <summary>
@@ -213,8 +215,8 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 return;
             }
 
-            // Rejects the data only when both marker bytes differ from the expected values.
-            if (btConfigRead[0] != 0xe9 && btConfigRead[1] != 0x03)
+            // Rejects the data unless both marker bytes hold the expected values.
+            if (btConfigRead[0] != 0xe9 || btConfigRead[1] != 0x03)
             {
                 MessageBox.Show(Application.Current.FindResource("InvalidConfiguration").ToString());
                 return;
@@ -234,20 +236,21 @@ namespace _160ReaderSetting.RadioFrequencySettings
                     rbUID.IsChecked = true;
                 }
                 // Byte 4 holds the format code plus 0x20 when reversed order is on. For example
-                // 0x31 is reversed with hex 8 digits (0x11). The flag is removed here so the
-                // switch below sees the bare code. rbFanMa_Checked does not add 0x20 again because
+                // 0x31 is reversed with hex 8 digits (0x11). The switch below sees the bare code;
+                // the buffer keeps the flag. rbFanMa_Checked does not add 0x20 again because
                 // isRead is set.
-                if (btConfiguration[4] >= 0x20)
+                int format = btConfiguration[4];
+                if (format >= 0x20)
                 {
                     rbFanMa.IsChecked = true;
-                    btConfiguration[4] -= 0x20;
+                    format -= 0x20;
                 }
                 else
                 {
                     rbNormalCode.IsChecked = true;
                 }
 
-                switch (btConfiguration[4])
+                switch (format)
                 {
                     case 0x00:
                         rbDecimalTenFour.IsChecked = true;
