@@ -4,8 +4,8 @@
 ''' </summary>
 Public Class Form1
     ''' <summary>
-    ''' Stays IntPtr.Zero until hc_init returns. Disconnect skips hc_exit while the value is 0 or
-    ''' below.
+    ''' Stays IntPtr.Zero until hc_init returns, and again after Disconnect, which skips hc_exit
+    ''' while the value is 0 or below.
     ''' </summary>
     Dim icdev As IntPtr = IntPtr.Zero
 
@@ -498,6 +498,7 @@ Public Class Form1
         If icdev.ToInt32() <= 0 Then Exit Sub '指针报错，指针地址小于等于0
 
         Reader.hc_exit(icdev)
+        icdev = IntPtr.Zero
         lbResultAdd("hc_exit success！")
     End Sub
 

@@ -592,7 +592,7 @@ public static extern int ICC_Reader_PowerOff(int ReaderIntPtr, byte ICC_Slot_No)
 [DllImport(dllPath)]
 public static extern int ICC_Reader_GetStatus(int ReaderIntPtr, byte ICC_Slot_No);
 [DllImport(dllPath)]
-public static extern int ICC_Reader_Application(int ReaderIntPtr, byte ICC_Slot_No, long Lenth_of_Command_APDU, byte Command_APDU, byte Response_APDU);
+public static extern int ICC_Reader_Application(int ReaderIntPtr, byte ICC_Slot_No, int Lenth_of_Command_APDU, byte[] Command_APDU, byte[] Response_APDU);
 [DllImport(dllPath)]
 public static extern int ICC_Reader_Libinfo(Byte[] info);//返回版本信息
 

@@ -3,6 +3,7 @@
 using System;
 using System.Threading;
 using System.ComponentModel;
+using System.Configuration;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
@@ -19,7 +20,6 @@ namespace ReaderService
 	{
 
         #region 字段
-            private short st;
             //必需的設計師變數。
             private System.ComponentModel.IContainer components;
             private IntPtr icdev = (IntPtr)0;
@@ -28,6 +28,11 @@ namespace ReaderService
             private string readerLog = Path.GetTempPath()+ "ReaderServiceLog-" + DateTime.Now.ToString("yyyyMMdd") + ".txt";
 
             private byte[] rst = new byte[2048];   
+            // Connections log from their own threads; one write at a time keeps the file free for the next.
+            private readonly object logLock = new object();
+            // Origins (scheme://host[:port]) of the web pages that may use the reader, from the AllowedOrigins
+            // setting (ReaderService.exe.config), separated by spaces.
+            private string[] allowedOrigins = (ConfigurationManager.AppSettings["AllowedOrigins"] ?? "").Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
         #endregion
 
 		#region 构造器
@@ -59,15 +64,15 @@ namespace ReaderService
             {
                 string s = Path.GetFileNameWithoutExtension(readerLog);
                 s = s.Substring(17);
-                int i1 = Int32.Parse(s);
+                DateTime i1 = DateTime.ParseExact(s, "yyyyMMdd", null);
                 DirectoryInfo di = new DirectoryInfo(temp);
                 foreach (FileInfo fi in di.GetFiles("*.txt"))
                 {
                     s = fi.Name;
                     if (s.IndexOf("ReaderServiceLog-") != -1)
                     {
-                        int i2 = Int32.Parse(s.Substring(17, 8));
-                        if ((i1 - i2) > 7)
+                        DateTime i2 = DateTime.ParseExact(s.Substring(17, 8), "yyyyMMdd", null);
+                        if ((i1 - i2).TotalDays > 7)
                         {
                             File.Delete(fi.FullName);
                         }
@@ -82,6 +87,7 @@ namespace ReaderService
         {
             Thread.Sleep(1000);
 
+            lock (logLock)
             using (FileStream fs = new FileStream(readerLog, FileMode.Append))
             {
                 using (StreamWriter sw = new StreamWriter(fs))
@@ -102,6 +108,14 @@ namespace ReaderService
             {
                 socket.OnOpen = () =>
                 {
+                    // A browser names the page's origin; a client that names none is not a web page.
+                    string origin = socket.ConnectionInfo.Origin;
+                    if (!String.IsNullOrEmpty(origin) && !allowedOrigins.Contains(origin, StringComparer.OrdinalIgnoreCase))
+                    {
+                        socket.Close();
+                        return;
+                    }
+                    lock (logLock)
                     using (FileStream fs = new FileStream(readerLog, FileMode.Append))
                     {
                         using (StreamWriter sw = new StreamWriter(fs))
@@ -112,6 +126,7 @@ namespace ReaderService
                 };
                 socket.OnClose = () =>
                 {
+                    lock (logLock)
                     using (FileStream fs = new FileStream(readerLog, FileMode.Append))
                     {
                         using (StreamWriter sw = new StreamWriter(fs))
@@ -122,6 +137,7 @@ namespace ReaderService
                 };
                 socket.OnMessage = message =>
                 {
+                    lock (logLock)
                     using (FileStream fs = new FileStream(readerLog, FileMode.Append))
                     {
                         using (StreamWriter sw = new StreamWriter(fs))
@@ -155,11 +171,14 @@ namespace ReaderService
         {
             string[] substr = strData.Split(new char[] { '|' });
             int count = substr.Length;
-            if ((Int32.Parse(substr[0]) != 165) || (Int32.Parse(substr[count - 1]) != 213))//检查包的包头和包尾
+            int head, tail;
+            if (!Int32.TryParse(substr[0], out head) || head != 165 || !Int32.TryParse(substr[count - 1], out tail) || tail != 213)//检查包的包头和包尾
                 return false;
 
             Array.Clear(rst, 0, 2048);
-            int cmd = Int32.Parse(substr[1]);
+            int cmd;
+            Int32.TryParse(substr[1], out cmd);//a command that is not a number stays 0, which no case knows
+            short st;
 
             //处理参数
             string[] str = substr.Skip(2).Take(count - 3).ToArray();//取得数组中的一部分 ：http://msdn.microsoft.com/zh-cn/library/bb548891.aspx 

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Concurrent;
 using System.IO;
 using System.Linq;
+using System.Threading;
 using WebSocketSharp;
 using Xunit;
 
@@ -26,12 +27,22 @@ namespace ReaderService.Tests
         private static readonly Lazy<StartedService> service = new Lazy<StartedService>(() => new StartedService());
         private readonly WebSocket socket = new WebSocket("ws://127.0.0.1:8256/ReaderWebServer");
         private readonly BlockingCollection<string> messages = new BlockingCollection<string>();
+        private readonly ManualResetEvent closed = new ManualResetEvent(false);
 
-        public ReaderClient()
+        /// <summary>Connects as a web page from origin would; null connects as a client that is no web page.</summary>
+        public ReaderClient(string origin = null)
         {
             Assert.NotNull(service.Value);
+            socket.Origin = origin;
             socket.OnMessage += (sender, e) => messages.Add(e.Data);
+            socket.OnClose += (sender, e) => closed.Set();
             socket.Connect();
+        }
+
+        /// <summary>Whether the service closed the connection within 5 seconds.</summary>
+        public bool Closed()
+        {
+            return closed.WaitOne(5000);
         }
 
         /// <summary>Points the reader stand-in at a card file holding these lines.</summary>

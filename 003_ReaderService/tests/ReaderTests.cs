@@ -18,6 +18,19 @@ namespace ReaderService.Tests
         }
 
         [Fact]
+        public void PageOfAnOriginNotListedIsRefused()
+        {
+            using (ReaderClient client = new ReaderClient("http://localhost:8080"))
+            {
+                Assert.True(client.Connect() > 0);
+            }
+            using (ReaderClient client = new ReaderClient("http://example.com"))
+            {
+                Assert.True(client.Closed());
+            }
+        }
+
+        [Fact]
         public void IdentityAndState()
         {
             ReaderClient.UseCards("snr=0102030405060708090A");

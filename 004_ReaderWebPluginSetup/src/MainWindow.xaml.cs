@@ -33,8 +33,8 @@ namespace ReaderWebPluginSetup
         string serviceProgram = "ReaderService.exe";
         bool isUninstall = false;
         /// <summary>
-        /// One state dictionary is shared by install and uninstall for the life of the window, so
-        /// an uninstall after an install in the same session reuses that install's state.
+        /// One state dictionary is handed to install and uninstall for the life of the window; each
+        /// runs on a copy of it in the installer's own application domain.
         /// </summary>
         System.Collections.IDictionary savedState = new System.Collections.Hashtable();
 
@@ -69,6 +69,7 @@ namespace ReaderWebPluginSetup
                     File.Delete(systemFile + "hc_icrf32.dll");
                     File.Delete(systemFile + "NdefLibrary.dll");
                     File.Delete(systemFile + "WltRS.dll");
+                    File.Delete(serviceFilePath + ".config");
                     File.Delete(serviceFilePath);
                 }
                 catch
@@ -109,6 +110,7 @@ namespace ReaderWebPluginSetup
                         // check, so they never replace the files of a service that is already
                         // registered.
                         File.Copy(currentFile + serviceProgram, serviceFilePath, true);
+                        File.Copy(currentFile + serviceProgram + ".config", serviceFilePath + ".config", true);
                         File.Copy(currentFile + "Fleck.dll", systemFile + "Fleck.dll", true);
                         File.Copy(currentFile + "hc_icrf32.dll", systemFile + "hc_icrf32.dll", true);
                         File.Copy(currentFile + "NdefLibrary.dll", systemFile + "NdefLibrary.dll", true);
@@ -275,15 +277,7 @@ namespace ReaderWebPluginSetup
         {
             try
             {
-                using (AssemblyInstaller installer = new AssemblyInstaller())
-                {
-                    installer.UseNewContext = true;
-                    installer.Path = serviceFilePath;
-                    installer.Install(savedState);
-                    // Install and Commit run in sequence on the same state. An exception from
-                    // Install skips Commit and passes up to the caller.
-                    installer.Commit(savedState);
-                }
+                RunInstaller(true);
             }
             catch (Exception ex)
             {
@@ -297,12 +291,7 @@ namespace ReaderWebPluginSetup
         {
             try
             {
-                using (AssemblyInstaller installer = new AssemblyInstaller())
-                {
-                    installer.UseNewContext = true;
-                    installer.Path = serviceFilePath;
-                    installer.Uninstall(savedState);
-                }
+                RunInstaller(false);
             }
             catch (Exception ex)
             {
@@ -314,6 +303,45 @@ namespace ReaderWebPluginSetup
             }
         }
         /// <summary>
+        /// The installer loads the service executable into the application domain it runs in. It runs
+        /// in a domain of its own, unloaded afterwards, so this process keeps no hold on the file and
+        /// Window_Closed can delete it after an uninstall.
+        /// </summary>
+        void RunInstaller(bool install)
+        {
+            AppDomain domain = AppDomain.CreateDomain(serviceName);
+            try
+            {
+                domain.SetData("path", serviceFilePath);
+                domain.SetData("state", savedState);
+                domain.SetData("install", install);
+                domain.DoCallBack(RunInstallerInDomain);
+            }
+            finally
+            {
+                AppDomain.Unload(domain);
+            }
+        }
+        static void RunInstallerInDomain()
+        {
+            AppDomain domain = AppDomain.CurrentDomain;
+            System.Collections.IDictionary savedState = (System.Collections.IDictionary)domain.GetData("state");
+            using (AssemblyInstaller installer = new AssemblyInstaller())
+            {
+                installer.UseNewContext = true;
+                installer.Path = (string)domain.GetData("path");
+                if ((bool)domain.GetData("install"))
+                {
+                    installer.Install(savedState);
+                    // Install and Commit run in sequence on the same state. An exception from
+                    // Install skips Commit and passes up to the caller.
+                    installer.Commit(savedState);
+                }
+                else
+                    installer.Uninstall(savedState);
+            }
+        }
+        /// <summary>
         /// 启动服务
         /// </summary>
         void ServiceStart()
@@ -322,8 +350,10 @@ namespace ReaderWebPluginSetup
             {
                 using (ServiceController sc = new ServiceController(serviceName))
                 {
-                    // Start is only requested from the Stopped state. A service in a pending state
-                    // is left alone, yet the caller still reports that it started.
+                    // Start is only requested from the Stopped state. A service that is stopping is
+                    // waited for first; a wait that runs out throws to the caller.
+                    if (sc.Status == ServiceControllerStatus.StopPending)
+                        sc.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30));
                     if (sc.Status == ServiceControllerStatus.Stopped)
                         sc.Start();
                 }
@@ -342,9 +372,12 @@ namespace ReaderWebPluginSetup
             {
                 using (ServiceController sc = new ServiceController(serviceName))
                 {
-                    // Stop is only requested while the service is Running. Start does not wait for
-                    // the service to reach Running, and Stop does not wait for it to reach
+                    // Stop is only requested while the service is Running. A service that is starting
+                    // is waited for first; a wait that runs out throws to the caller. Start does not
+                    // wait for the service to reach Running, and Stop does not wait for it to reach
                     // Stopped.
+                    if (sc.Status == ServiceControllerStatus.StartPending)
+                        sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30));
                     if (sc.Status == ServiceControllerStatus.Running)
                         sc.Stop();
                 }

@@ -16,12 +16,20 @@ namespace Fleck
         public static LogLevel Level;
     }
 
+    public interface IWebSocketConnectionInfo
+    {
+        /// <summary>The handshake's Origin header; null when the client sent none.</summary>
+        string Origin { get; }
+    }
+
     public interface IWebSocketConnection
     {
         Action OnOpen { get; set; }
         Action OnClose { get; set; }
         Action<string> OnMessage { get; set; }
+        IWebSocketConnectionInfo ConnectionInfo { get; }
         void Send(string message);
+        void Close();
     }
 
     /// <summary>
@@ -55,13 +63,23 @@ namespace Fleck
             public Action OnClose { get; set; } = () => { };
             public Action<string> OnMessage { get; set; } = message => { };
 
+            public IWebSocketConnectionInfo ConnectionInfo
+            {
+                get { return Owner; }
+            }
+
             public void Send(string message)
             {
                 Owner.SendText(message);
             }
+
+            public void Close()
+            {
+                Owner.Context.WebSocket.Close();
+            }
         }
 
-        private class Behavior : WebSocketBehavior
+        private class Behavior : WebSocketBehavior, IWebSocketConnectionInfo
         {
             public readonly Connection Connection = new Connection();
 
@@ -70,6 +88,11 @@ namespace Fleck
                 // Browsers offer permessage-deflate, whose replies WebSocketSharp sends garbled to them.
                 IgnoreExtensions = true;
                 Connection.Owner = this;
+            }
+
+            public string Origin
+            {
+                get { return Context.Origin; }
             }
 
             public void SendText(string message)

@@ -64,21 +64,20 @@ namespace _160ReaderSetting.RadioFrequencySettings
             btConfiguration[0] = 0xe9;
             btConfiguration[1] = 0x03;
             cbSuffix.SelectedIndex = 1;
-            rbChinese.IsChecked = true;
             tiUid.IsSelected = true;
             rbNormalCode.IsChecked = true;
             tiUid.IsSelected = true;
         }
 
         /// <summary>
-        /// Loads the Chinese resource dictionary so FindResource returns Chinese strings. The
-        /// tooltip resource uses '|' as a line separator, which is turned into a carriage return.
-        /// lag is the language index passed to GetErrMsg.
+        /// Loads the Chinese resource dictionary in place of the other language's, so FindResource
+        /// returns Chinese strings. The tooltip resource uses '|' as a line separator, which is
+        /// turned into a carriage return. lag is the language index passed to GetErrMsg.
         /// </summary>
         private void rbChinese_Checked(object sender, RoutedEventArgs e)
         {
             ResourceDictionary resourceDictionary = Application.Current.Resources;
-            Application.Current.Resources.MergedDictionaries.Remove(resourceDictionary);
+            resourceDictionary.MergedDictionaries.Clear();
             resourceDictionary = new ResourceDictionary() { Source = new Uri("./zh-CN.xaml", UriKind.Relative) };
             Application.Current.Resources.MergedDictionaries.Add(resourceDictionary);
 
@@ -105,7 +104,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
         private void rbEnglish_Checked(object sender, RoutedEventArgs e)
         {
             ResourceDictionary resourceDictionary = Application.Current.Resources;
-            Application.Current.Resources.MergedDictionaries.Remove(resourceDictionary);
+            resourceDictionary.MergedDictionaries.Clear();
             resourceDictionary = new ResourceDictionary() { Source = new Uri("./en-US.xaml", UriKind.Relative) };
             Application.Current.Resources.MergedDictionaries.Add(resourceDictionary);
 
@@ -228,12 +227,20 @@ namespace _160ReaderSetting.RadioFrequencySettings
             isRead = true;
             Array.Copy(btConfigRead, btConfiguration, 16);
             //UID格式
-            if (btConfiguration[9] == 0x10 || btConfiguration[9] == 0x15 || btConfiguration[9] == 0x16 || btConfiguration[9] == 0x17)
+            if (btConfiguration[9] == 0x10 || btConfiguration[9] == 0x13 || btConfiguration[9] == 0x14 || btConfiguration[9] == 0x15 || btConfiguration[9] == 0x16 || btConfiguration[9] == 0x17)
             {
                 tiUid.IsSelected = true;
                 if (btConfiguration[9] == 0x10)
                 {
                     rbUID.IsChecked = true;
+                }
+                else if (btConfiguration[9] == 0x14)
+                {
+                    rbCid.IsChecked = true;
+                }
+                else if (btConfiguration[9] == 0x13)
+                {
+                    rbBankNumber.IsChecked = true;
                 }
                 // Byte 4 holds the format code plus 0x20 when reversed order is on. For example
                 // 0x31 is reversed with hex 8 digits (0x11). The switch below sees the bare code;
@@ -314,6 +321,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                     else if (inOut == 0x01)
                     {
                         rbAscInputLen.IsChecked = true;
+                        gridAscLen.Visibility = Visibility.Visible;
                         txtAscLen.Text = (btConfiguration[8] & 0x3f).ToString();
                     }
                     else if (inOut == 0x02)
@@ -338,6 +346,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                     else if (inOut == 0x01)
                     {
                         rbHexInputLen.IsChecked = true;
+                        gridHexLen.Visibility = Visibility.Visible;
                         txtHexLen.Text = (btConfiguration[8] & 0x3f).ToString();
                     }
                     txtPassword.Text = Reader.BinToHexString(btConfiguration, 16).Substring(20);
@@ -658,7 +667,12 @@ namespace _160ReaderSetting.RadioFrequencySettings
             {
                 if (txtSector.Text.Length > 0)
                 {
-                    btConfiguration[2] = byte.Parse(txtSector.Text);
+                    if (!byte.TryParse(txtSector.Text, out btConfiguration[2]))
+                    {
+                        MessageBox.Show(Application.Current.FindResource("NumberCannotGreater255").ToString());
+                        txtSector.Text = "";
+                        return;
+                    }
                 }
                 else
                 {
@@ -675,7 +689,12 @@ namespace _160ReaderSetting.RadioFrequencySettings
             {
                 if (txtBlock.Text.Length > 0)
                 {
-                    btConfiguration[3] = byte.Parse(txtBlock.Text);
+                    if (!byte.TryParse(txtBlock.Text, out btConfiguration[3]))
+                    {
+                        MessageBox.Show(Application.Current.FindResource("NumberCannotGreater255").ToString());
+                        txtBlock.Text = "";
+                        return;
+                    }
                 }
                 else
                 {
