@@ -11,28 +11,28 @@ namespace _160ReaderSetting.MagneticStripeSttings
     public partial class MagneticStripe : Window
     {
         private IntPtr icdev = IntPtr.Zero;
-        //lag: 0->中文  1->英文
-        private short lag;
+        //language: 0->中文  1->英文
+        private short language;
         public MagneticStripe()
         {
             InitializeComponent();
         }
 
         /// <summary>
-        /// Loads the language dictionary the same way the RadioFrequency window does; lag is the
-        /// language index passed to GetErrMsg.
+        /// Loads the language dictionary the same way the RadioFrequency window does; language is the
+        /// index passed to GetErrMsg.
         /// </summary>
         private void Window_Loaded(object sender, RoutedEventArgs e)
         {
             if (CultureInfo.CurrentCulture.Name == "zh-CN")
             {
                 Application.Current.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("./zh-CN.xaml", UriKind.Relative) });
-                lag = 0;
+                language = 0;
             }
             else
             {
                 Application.Current.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("./en-US.xaml", UriKind.Relative) });
-                lag = 1;
+                language = 1;
             }
         }
 
@@ -48,7 +48,7 @@ namespace _160ReaderSetting.MagneticStripeSttings
                 Reader.dv_beep(icdev, 30);
                 return;
             }
-            tbResult.Text = Reader.GetErrMsg(lag, (short)icdev.ToInt32());
+            tbResult.Text = Reader.GetErrMsg(language, (short)icdev.ToInt32());
         }
 
         private void btnDisConnectDevice_Click(object sender, RoutedEventArgs e)
@@ -57,7 +57,7 @@ namespace _160ReaderSetting.MagneticStripeSttings
             if (result == 0)
                 tbResult.Text = Application.Current.FindResource("DisconnectSucceeded").ToString();
             else
-                tbResult.Text = Reader.GetErrMsg(lag, result);
+                tbResult.Text = Reader.GetErrMsg(language, result);
         }
 
         /// <summary>
@@ -82,7 +82,7 @@ namespace _160ReaderSetting.MagneticStripeSttings
             else
             {
                 txtTrack1.Text = txtTrack2.Text = txtTrack3.Text = "";
-                tbResult.Text = Reader.GetErrMsg(lag, st);
+                tbResult.Text = Reader.GetErrMsg(language, st);
             }
         }
     }

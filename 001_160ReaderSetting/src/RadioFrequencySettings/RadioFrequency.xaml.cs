@@ -20,9 +20,9 @@ namespace _160ReaderSetting.RadioFrequencySettings
         private IntPtr icdev = IntPtr.Zero;
         private byte[] btConfiguration = new byte[16];
         private bool isRead;
-        private Binding bing = new Binding();
-        //lag: 0->中文  1->英文
-        private short lag;
+        private Binding binding = new Binding();
+        //language: 0->中文  1->英文
+        private short language;
         private byte ap;
         public RadioFrequency()
         {
@@ -72,7 +72,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
         /// <summary>
         /// Loads the Chinese resource dictionary in place of the other language's, so FindResource
         /// returns Chinese strings. The tooltip resource uses '|' as a line separator, which is
-        /// turned into a carriage return. lag is the language index passed to GetErrMsg.
+        /// turned into a carriage return. language is the index passed to GetErrMsg.
         /// </summary>
         private void rbChinese_Checked(object sender, RoutedEventArgs e)
         {
@@ -84,7 +84,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
             string translate = Application.Current.FindResource("F3Bytes2Groups10InDecimalToolTip").ToString();
             rb2H3D4H5D.ToolTip = translate.Replace('|', '\r');
 
-            lag = 0;
+            language = 0;
 
             // The mode button names the mode it will switch to, so passive (ap 0) shows the "to
             // active" text.
@@ -99,7 +99,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
         }
 
         /// <summary>
-        /// English counterpart of rbChinese_Checked; lag 1 selects English error messages.
+        /// English counterpart of rbChinese_Checked; language 1 selects English error messages.
         /// </summary>
         private void rbEnglish_Checked(object sender, RoutedEventArgs e)
         {
@@ -111,7 +111,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
             string translate = Application.Current.FindResource("F3Bytes2Groups10InDecimalToolTip").ToString();
             rb2H3D4H5D.ToolTip = translate.Replace('|', '\r');
 
-            lag = 1;
+            language = 1;
 
             if (ap == 0x00)
             {
@@ -178,7 +178,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 }
             }
             // Reached when init fails or the mode query fails; st holds the failed call's code.
-            tbResult.Text = Reader.GetErrMsg(lag, st);
+            tbResult.Text = Reader.GetErrMsg(language, st);
         }
 
         /// <summary>
@@ -195,7 +195,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 CtrlSetEnable(true);
             }
             else
-                tbResult.Text = Reader.GetErrMsg(lag, result);
+                tbResult.Text = Reader.GetErrMsg(language, result);
         }
 
         /// <summary>
@@ -207,8 +207,8 @@ namespace _160ReaderSetting.RadioFrequencySettings
         private void btnReadSetting_Click(object sender, RoutedEventArgs e)
         {
             byte[] btConfigRead = new byte[16];
-            short TFLAG_E2 = Reader.srd_eeprom(icdev, 16, 16, btConfigRead);
-            if (TFLAG_E2 != 0x00)
+            short st = Reader.srd_eeprom(icdev, 16, 16, btConfigRead);
+            if (st != 0x00)
             {
                 tbResult.Text = Application.Current.FindResource("FailedConfiguration").ToString();
                 return;
@@ -610,7 +610,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
             }
         }
 
-        private void tbOutHex_Checked(object sender, RoutedEventArgs e)
+        private void rbOutHex_Checked(object sender, RoutedEventArgs e)
         {
             rbAscBlockLen.IsEnabled = false;
             rbAscInputLen.IsEnabled = false;
