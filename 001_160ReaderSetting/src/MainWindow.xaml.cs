@@ -34,7 +34,7 @@ namespace _160ReaderSetting
             }
             else if (rbtnMs.IsChecked == true)
             {
-                MagneticStripeSttings.MagneticStripe ms = new MagneticStripeSttings.MagneticStripe();
+                MagneticStripeSettings.MagneticStripe ms = new MagneticStripeSettings.MagneticStripe();
                 ms.Show();
             }
             // Closing the main window after opening a settings window keeps the application

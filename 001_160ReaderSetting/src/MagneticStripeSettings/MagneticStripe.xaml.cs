@@ -3,7 +3,7 @@ using System.Globalization;
 using System.Text;
 using System.Windows;
 
-namespace _160ReaderSetting.MagneticStripeSttings
+namespace _160ReaderSetting.MagneticStripeSettings
 {
     /// <summary>
     /// MagneticStripe.xaml 的交互逻辑
