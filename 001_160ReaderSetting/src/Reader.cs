@@ -13,29 +13,29 @@ namespace _160ReaderSetting
 
         #region Dll导入
 
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         private static extern UInt16 getErrMsg(Int16 st, Int16 lg, byte[] byMsg);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern IntPtr hc_init(Int16 port, UInt32 baud);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 hc_exit(IntPtr icdev);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 srd_ver(IntPtr icdev, Int16 len, byte[] data_buffer);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 dv_beep(IntPtr icdev, Int16 time);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 swr_eeprom(IntPtr icdev, Int16 offset, Int16 len, byte[] data_buffer);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 srd_eeprom(IntPtr icdev, Int16 offset, Int16 len, byte[] data_buffer);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 asc_hex(string asc, byte[] hex, int pair_len);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 hex_asc(byte[] hex, StringBuilder asc, int length);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 uhf_TAG_PaPower_Set(IntPtr icdev, UInt16 papower);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 dv_convert(IntPtr icdev, byte rw, out byte rap, byte wap);
-        [DllImport(Reader.dllPath, CharSet = CharSet.None, SetLastError = false, CallingConvention = CallingConvention.Winapi)]
+        [DllImport(dllPath)]
         public static extern Int16 read_magnetic_card(IntPtr icdev, byte timeout, out byte track1_len, byte[] track1_data, out byte track2_len, byte[] track2_data, out byte track3_len, byte[] track3_data);
 
         #endregion
@@ -57,8 +57,7 @@ namespace _160ReaderSetting
             UInt16 msglen = getErrMsg(st, lan, reStr);
             // Encoding.Default is the system ANSI code page, so the text reads correctly only when
             // it matches the driver's message encoding.
-            string Str = Encoding.Default.GetString(reStr, 0, msglen);
-            return Str;
+            return Encoding.Default.GetString(reStr, 0, msglen);
         }
         /// <summary>
         /// 将string转成byte[],仅限十六进制

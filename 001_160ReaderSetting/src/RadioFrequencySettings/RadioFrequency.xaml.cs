@@ -385,8 +385,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 case 0x2A: 
                     break;
             }
-            String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-            tbSettingData.Text = ConfigStr;
+            tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             tbResult.Text = Application.Current.FindResource("ReadConfigurationSucceeded").ToString();
             Reader.dv_beep(icdev, 30);
             // Re-enables the handlers. From here on, control edits change btConfiguration again.
@@ -493,8 +492,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                     btConfiguration[4] += 0x20;
                 }
 
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -507,8 +505,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
             if (!isRead)
             {
                 btConfiguration[4] += 0x20;
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -517,8 +514,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
             if (!isRead)
             {
                 btConfiguration[4] -= 0x20;
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -538,8 +534,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 {
                     btConfiguration[5] = 0x00;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -555,8 +550,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 {
                     btConfiguration[6] = 0x00;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -565,10 +559,9 @@ namespace _160ReaderSetting.RadioFrequencySettings
         /// </summary>
         private void cbSuffix_SelectionChanged(object sender, SelectionChangedEventArgs e)
         {
-            int SuffixChoice = cbSuffix.SelectedIndex;
             if (!isRead)
             {
-                switch (SuffixChoice)
+                switch (cbSuffix.SelectedIndex)
                 {
                     case 0:
                         btConfiguration[7] = 0x2c;
@@ -586,8 +579,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                         btConfiguration[7] = 0xF4;
                         break;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -623,8 +615,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 // byte 8 mode 2 cannot be chosen here.
                 btConfiguration[9] = 0x12;
                 rbHexBlockLen.IsChecked = true;
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -656,8 +647,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 {
                     btConfiguration[8] = 0x80;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -678,8 +668,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 {
                     btConfiguration[2] = 0x00;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -700,8 +689,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 {
                     btConfiguration[3] = 0x00;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -732,8 +720,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 {
                     btConfiguration[8] = 0x40;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -759,8 +746,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                 {
                     btConfiguration[8] = 0x40;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -775,8 +761,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
             {
                 String password = txtPassword.Text.PadRight(12, '0');
                 Array.Copy(Reader.HexStringToBin(password), 0, btConfiguration, 10, 6);
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -830,8 +815,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                     rbDecimalTenFour.IsChecked = true;
                     return;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -845,8 +829,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
                     rbDecimalTenFour.IsChecked = true;
                     return;
                 }
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
@@ -855,8 +838,7 @@ namespace _160ReaderSetting.RadioFrequencySettings
             if (!isRead)
             {
                 btConfiguration[9] = 0x13;
-                String ConfigStr = Reader.BinToHexString(btConfiguration, 16);
-                tbSettingData.Text = ConfigStr;
+                tbSettingData.Text = Reader.BinToHexString(btConfiguration, 16);
             }
         }
 
