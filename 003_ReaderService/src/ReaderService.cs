@@ -22,7 +22,7 @@ namespace ReaderService
         #region 字段
             //必需的設計師變數。
             private System.ComponentModel.IContainer components;
-            private IntPtr icdev = (IntPtr)0;
+            private IntPtr icdev = IntPtr.Zero;
 
             private string temp = Path.GetTempPath();
             private string readerLog = Path.GetTempPath()+ "ReaderServiceLog-" + DateTime.Now.ToString("yyyyMMdd") + ".txt";
@@ -64,15 +64,15 @@ namespace ReaderService
             {
                 string s = Path.GetFileNameWithoutExtension(readerLog);
                 s = s.Substring(17);
-                DateTime i1 = DateTime.ParseExact(s, "yyyyMMdd", null);
+                DateTime today = DateTime.ParseExact(s, "yyyyMMdd", null);
                 DirectoryInfo di = new DirectoryInfo(temp);
                 foreach (FileInfo fi in di.GetFiles("*.txt"))
                 {
                     s = fi.Name;
                     if (s.IndexOf("ReaderServiceLog-") != -1)
                     {
-                        DateTime i2 = DateTime.ParseExact(s.Substring(17, 8), "yyyyMMdd", null);
-                        if ((i1 - i2).TotalDays > 7)
+                        DateTime logDay = DateTime.ParseExact(s.Substring(17, 8), "yyyyMMdd", null);
+                        if ((today - logDay).TotalDays > 7)
                         {
                             File.Delete(fi.FullName);
                         }
@@ -163,7 +163,7 @@ namespace ReaderService
         {
             socket.Send(165 + "|" + cmd + "|" + errcode + "|" + Reader.GetErrMsg(0, errcode) + "|" + 213);
         }
-        private void SendResultFialed(IWebSocketConnection socket, Int32 cmd, string strErr)
+        private void SendResultFailed(IWebSocketConnection socket, Int32 cmd, string strErr)
         {
         }
         
@@ -186,15 +186,14 @@ namespace ReaderService
             switch (cmd)
             {
                 case 10: //exem //ConnectReader
-                    IntPtr ret = SmartReader.ConnectReader(str);
-                    int retint = ret.ToInt32();
+                    int retint = SmartReader.ConnectReader(str).ToInt32();
                     if (retint > 0)
                     {
-                        SendResult(socket,10,retint.ToString());
+                        SendResult(socket, cmd, retint.ToString());
                     }
                     else
                     {
-                        SendResult(socket, 10, (Int16)retint);
+                        SendResult(socket, cmd, (Int16)retint);
                     }
                     break;
                 case 11: //exem //DisconnectReader
@@ -1499,7 +1498,7 @@ namespace ReaderService
                     }
                     break;
                 case 228://Exem////////////////
-                    st = SmartReader.Sle4428Portect(str);
+                    st = SmartReader.Sle4428Protect(str);
                     if (st == 0)
                     {
                         SendResult(socket, cmd);

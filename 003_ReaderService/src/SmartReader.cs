@@ -875,7 +875,7 @@ namespace ReaderService
             return Reader.wrwpb_4428(Handle(str), Int16.Parse(str[1]), (short)data.Length, data);
         }
 
-        public static short Sle4428Portect(string[] str)
+        public static short Sle4428Protect(string[] str)
         {
             byte[] data = Utils.HexStringToBin(str[2]);
             return Reader.pwr_4428(Handle(str), Int16.Parse(str[1]), (short)data.Length, data);
