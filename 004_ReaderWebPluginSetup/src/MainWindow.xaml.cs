@@ -23,13 +23,13 @@ namespace ReaderWebPluginSetup
         /// Taken once, when the window is created. The service and library files are read from the
         /// current directory, which may differ from the folder holding this tool.
         /// </summary>
-        string currentFile = Directory.GetCurrentDirectory() + "\\";
+        string currentFolder = Directory.GetCurrentDirectory() + "\\";
         string serviceName = "ReaderService";
         /// <summary>
         /// SystemX86 is the 32-bit system folder, which maps to SysWOW64 on 64-bit Windows. All
         /// copies, the installer path and the deletes use this folder.
         /// </summary>
-        string systemFile = Environment.GetFolderPath(Environment.SpecialFolder.SystemX86) + "\\";
+        string systemFolder = Environment.GetFolderPath(Environment.SpecialFolder.SystemX86) + "\\";
         string serviceProgram = "ReaderService.exe";
         bool isUninstall = false;
         /// <summary>
@@ -53,7 +53,7 @@ namespace ReaderWebPluginSetup
         {
             // The path is set only once the window has loaded. Any handler that runs before Loaded
             // would see it as null.
-            serviceFilePath = systemFile + serviceProgram;
+            serviceFilePath = systemFolder + serviceProgram;
         }
         private void Window_Closed(object sender, EventArgs e)
         {
@@ -65,10 +65,10 @@ namespace ReaderWebPluginSetup
                 {
                     // These names must match the files copied by BtnInstall_Click. A library added
                     // there has to be added here too, or it stays behind after uninstall.
-                    File.Delete(systemFile + "Fleck.dll");
-                    File.Delete(systemFile + "hc_icrf32.dll");
-                    File.Delete(systemFile + "NdefLibrary.dll");
-                    File.Delete(systemFile + "WltRS.dll");
+                    File.Delete(systemFolder + "Fleck.dll");
+                    File.Delete(systemFolder + "hc_icrf32.dll");
+                    File.Delete(systemFolder + "NdefLibrary.dll");
+                    File.Delete(systemFolder + "WltRS.dll");
                     File.Delete(serviceFilePath + ".config");
                     File.Delete(serviceFilePath);
                 }
@@ -109,12 +109,12 @@ namespace ReaderWebPluginSetup
                         // The copies overwrite existing files. They run only after the existence
                         // check, so they never replace the files of a service that is already
                         // registered.
-                        File.Copy(currentFile + serviceProgram, serviceFilePath, true);
-                        File.Copy(currentFile + serviceProgram + ".config", serviceFilePath + ".config", true);
-                        File.Copy(currentFile + "Fleck.dll", systemFile + "Fleck.dll", true);
-                        File.Copy(currentFile + "hc_icrf32.dll", systemFile + "hc_icrf32.dll", true);
-                        File.Copy(currentFile + "NdefLibrary.dll", systemFile + "NdefLibrary.dll", true);
-                        File.Copy(currentFile + "WltRS.dll", systemFile + "WltRS.dll", true);
+                        File.Copy(currentFolder + serviceProgram, serviceFilePath, true);
+                        File.Copy(currentFolder + serviceProgram + ".config", serviceFilePath + ".config", true);
+                        File.Copy(currentFolder + "Fleck.dll", systemFolder + "Fleck.dll", true);
+                        File.Copy(currentFolder + "hc_icrf32.dll", systemFolder + "hc_icrf32.dll", true);
+                        File.Copy(currentFolder + "NdefLibrary.dll", systemFolder + "NdefLibrary.dll", true);
+                        File.Copy(currentFolder + "WltRS.dll", systemFolder + "WltRS.dll", true);
                         // The installer loads serviceFilePath, so the service executable must
                         // already be copied into the system folder before this call.
                         InstallService();
